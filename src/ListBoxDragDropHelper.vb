@@ -51,6 +51,9 @@ Public Class ListBoxDragDropHelper
             _listBox.IsCancelDragEvent = False
             Exit Sub
         End If
+        Dim dropArgs As New CancellableDropEventArgs
+        RaiseEvent Drop(Me, dropArgs)
+        If dropArgs.Cancel Then Exit Sub
         If e.Data.GetDataPresent("FileGroupDescriptor") Then
             'Outlook file
             Try
