@@ -1,7 +1,6 @@
 Imports RalnoRo.WinForms.Base
 Imports RalnoRo.WinForms.Controls.ListBoxes
 
-' Lists the files dropped on its window.
 Module Program
     Sub Main()
         Dim listBox As New ListBox With {.Dock = DockStyle.Fill}

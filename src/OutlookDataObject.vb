@@ -1,15 +1,15 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
-Imports ComTypes = System.Runtime.InteropServices.ComTypes
+Imports System.Runtime.InteropServices.ComTypes
 
 Namespace Global.RalnoRo.WinForms.Helpers
     ''' <summary>
     ''' Reads the names and contents of items dragged from Outlook.
     ''' </summary>
     Public Class OutlookDataObject
-        Private ReadOnly _data As IDataObject
+        Private ReadOnly _data As Windows.Forms.IDataObject
 
-        Public Sub New(data As IDataObject)
+        Public Sub New(data As Windows.Forms.IDataObject)
             _data = data
         End Sub
 
@@ -26,13 +26,13 @@ Namespace Global.RalnoRo.WinForms.Helpers
                 Case "FileContents"
                     Dim streams(DirectCast(GetData("FileGroupDescriptor"), String()).Length - 1) As MemoryStream
                     For i = 0 To streams.Length - 1
-                        Dim formatEtc As New ComTypes.FORMATETC With {
+                        Dim formatEtc As New FORMATETC With {
                             .cfFormat = CShort(DataFormats.GetFormat("FileContents").Id),
-                            .dwAspect = ComTypes.DVASPECT.DVASPECT_CONTENT, .lindex = i,
-                            .tymed = ComTypes.TYMED.TYMED_ISTREAM}
-                        Dim medium As ComTypes.STGMEDIUM
+                            .dwAspect = DVASPECT.DVASPECT_CONTENT, .lindex = i,
+                            .tymed = TYMED.TYMED_ISTREAM}
+                        Dim medium As STGMEDIUM
                         DirectCast(_data, ComTypes.IDataObject).GetData(formatEtc, medium)
-                        Dim stream = DirectCast(Marshal.GetObjectForIUnknown(medium.unionmember), ComTypes.IStream)
+                        Dim stream = DirectCast(Marshal.GetObjectForIUnknown(medium.unionmember), IStream)
                         Marshal.Release(medium.unionmember)
                         Dim stat As ComTypes.STATSTG
                         stream.Stat(stat, 1)

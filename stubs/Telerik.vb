@@ -1,5 +1,4 @@
-' Stand-in for Telerik UI for WinForms, which no registry serves: the members that
-' ListBoxDragDropHelper calls, on a Windows Forms ListBox.
+' Stand-in for Telerik UI for WinForms: the members ListBoxDragDropHelper calls, on a ListBox.
 Namespace Telerik.WinControls
     Public Class RadDragDropService
     End Class
@@ -22,11 +21,7 @@ Namespace Telerik.WinControls.UI
     Public Class RadListControl
         Inherits ListBox
 
-        Public ReadOnly Property ListElement As RadListElement
-
-        Public Sub New()
-            ListElement = New RadListElement With {.List = Me, .ElementTree = New RadElementTree With {.List = Me}}
-        End Sub
+        Public ReadOnly Property ListElement As New RadListElement With {.List = Me, .ElementTree = New RadElementTree With {.List = Me}}
 
         Public Shadows ReadOnly Property Items As RadListDataItemCollection
             Get
