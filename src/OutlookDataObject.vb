@@ -30,11 +30,11 @@ Namespace Global.RalnoRo.WinForms.Helpers
                             .cfFormat = CShort(DataFormats.GetFormat("FileContents").Id),
                             .dwAspect = DVASPECT.DVASPECT_CONTENT, .lindex = i,
                             .tymed = TYMED.TYMED_ISTREAM}
-                        Dim medium As STGMEDIUM
+                        Dim medium As New STGMEDIUM
                         DirectCast(_data, ComTypes.IDataObject).GetData(formatEtc, medium)
                         Dim stream = DirectCast(Marshal.GetObjectForIUnknown(medium.unionmember), IStream)
                         Marshal.Release(medium.unionmember)
-                        Dim stat As ComTypes.STATSTG
+                        Dim stat As New ComTypes.STATSTG
                         stream.Stat(stat, 1)
                         Dim buffer(CInt(stat.cbSize) - 1) As Byte
                         stream.Read(buffer, buffer.Length, IntPtr.Zero)
