@@ -118,7 +118,7 @@ Public Class ListBoxDragDropHelper
     End Sub
 
     Private Sub ListControl_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs)
-        Dim elementUnderMouse = TryCast(CType(_listBox.TelerikListControl.ListElement.ElementTree, Telerik.WinControls.RadElementTree).GetElementAtPoint(e.Location), RadListVisualItem)
+        Dim elementUnderMouse = TryCast(_listBox.TelerikListControl.ListElement.ElementTree.GetElementAtPoint(e.Location), RadListVisualItem)
         ' Only a double-click on an already selected row removes it; empty space or unselected
         ' rows do nothing.
         If e.Button = System.Windows.Forms.MouseButtons.Left AndAlso
