@@ -101,7 +101,7 @@ Public Class ListBoxDragDropHelper
                 Next
             Catch ex As Exception
                 ' Items saved before a failure stay in the list.
-                Dim uiMessage = String.Format("{0} attaching the Outlook email(s).{1}{2}If this happens again you may need to restart your computer.", "An error occurred while", vbNewLine, vbNewLine)
+                Dim uiMessage = String.Format("An error occurred while attaching the Outlook email(s).{0}{0}If this happens again you may need to restart your computer.", vbNewLine)
                 App.MainForm.LogHandledWindowsException("ListBoxDragDropHelper.ListBox_DragDrop", uiMessage, ex.ToString(), ex)
                 MessageBoxHelper.ShowOK(uiMessage, False)
             End Try
